@@ -331,7 +331,7 @@ SafeExit:
         For i = 1 To fileNames.FileCount()
             SharedGlobals.WriteToLog("CheckDuplicateEliminators", "Checking " & fileNames.FileName(i))
             fudge = 22
-            section = fileNames.FileName(i).Substring(Len(fileNames.FileName(i)) - 4)
+            section = fileNames.FileName(i).Substring(0, Len(fileNames.FileName(i)) - 4)
             fudge = 24
             contents = ReadContents(My.Application.Info.DirectoryPath & "\" & fileNames.FileName(i))
             fudge = 26
