@@ -4,7 +4,7 @@ Public Module SharedGlobals
     ''' folder (for example /tmp/Tutis.log).
     ''' </summary>
     Public Sub WriteToLog(ByVal location As String, ByVal text As String)
-        Dim logName As String = Reflection.Assembly.GetEntryAssembly().GetName().Name & ".log"
+        Dim logName As String = Process.GetCurrentProcess().ProcessName & ".log"
         IO.File.AppendAllText(IO.Path.Combine(IO.Path.GetTempPath(), logName), Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & location & ": " & text & Environment.NewLine)
     End Sub
 End Module
