@@ -7,7 +7,7 @@ Public Class frmTrialMode
     Public Property Activation As CActivation
 
     Private Sub frmTrialMode_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-        Me.Text = friendlyName & " - Trial Over"
+        Me.Text = friendlyName & " - Trial Mode"
         lblInstructions.Text = "The trial period of " & friendlyName & " has ended."
     End Sub
 
