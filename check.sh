@@ -4,7 +4,7 @@
 set -e
 cd "$(dirname "$0")"
 packages="mono-runtime mono-devel libmono-system-windows-forms4.0-cil libmono-system-xml-linq4.0-cil
-  xvfb xauth xdotool x11-utils poppler-utils cups printer-driver-cups-pdf"
+  xvfb xauth xdotool poppler-utils cups printer-driver-cups-pdf"
 missing=$(for p in $packages; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
 if [ -n "$missing" ]; then
   apt-get update -q >/dev/null

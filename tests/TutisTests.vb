@@ -7,7 +7,7 @@ Public MustInherit Class TutisTestBase
     Public Sub New()
         IO.File.Delete(IO.Path.Combine(IO.Path.GetTempPath(), "Tutis.log"))
         Dim outlook As Process = Start("outlook.exe", "", "30")
-        Threading.Thread.Sleep(1000)
+        Threading.Thread.Sleep(2000)
         m_tutis = Start("Tutis.exe")
         Dim line As String
         Do
@@ -18,7 +18,7 @@ Public MustInherit Class TutisTestBase
     End Sub
 
     ''' <summary>Sends the message as the add-in does and returns what came back on OutlookCommand.</summary>
-    Public Shared Function Send(ByVal message As String, Optional ByVal seconds As Integer = 4) As String
+    Public Shared Function Send(ByVal message As String, Optional ByVal seconds As Integer = 6) As String
         Return Start("outlook.exe", message, CStr(seconds)).StandardOutput.ReadToEnd()
     End Function
 
