@@ -5,7 +5,8 @@ Module Helpers
     Public ReadOnly Bin As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ".."))
     Public Const Profile As String = "ElnetoSoftware - Tests"
 
-    Sub New()
+    ''' <summary>The programs read their settings under this profile.</summary>
+    Public Sub UseTestProfile()
         SaveSetting("ElnetoSoftware", "ElnetoSoftware", "CurrentProfile", Profile)
     End Sub
 
@@ -52,6 +53,7 @@ Module Printing
     Public Const Jobs As String = "/var/spool/cups-pdf/jobs"
 
     Public Sub ResetPrintSettings()
+        UseTestProfile()
         SaveSetting(Profile, "PrintHelperEx", "PrintStyle", "BuiltIn")
         SaveSetting(Profile, "PrintHelperEx", "PrinterName", "")
         SaveSetting(Profile, "PrintHelperEx", "UserForcedPageOrientation", "Auto")

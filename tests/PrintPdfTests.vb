@@ -44,7 +44,8 @@ Public Class PrintPdfTests
     <InlineData("7", "ReduceToFit", "ReduceToFit")>
     Public Sub ReduceToFitSettingMapsToTheScaleTypes(ByVal setting As String, ByVal gnostice As String, ByVal atalasoft As String)
         SaveSetting(Profile, "PrintHelperEx", "ReduceToFit", setting)
-        Dim form As Object = Activator.CreateInstance(Type.GetType("PrintHelperEx.frmPrintPDF, PrintHelperEx"))
+        ' The scale type methods read only the settings, so the form is not built (nor shown).
+        Dim form As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(Type.GetType("PrintHelperEx.frmPrintPDF, PrintHelperEx"))
         Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Assert.Equal(gnostice, form.GetType().GetMethod("FetchPageScaleType", flags).Invoke(form, Nothing).ToString())
         Assert.Equal(atalasoft, form.GetType().GetMethod("FetchAtalasoftPageScaleType", flags).Invoke(form, Nothing).ToString())

@@ -5,6 +5,7 @@ Public MustInherit Class TutisTestBase
     Protected ReadOnly m_started As New List(Of String)
 
     Public Sub New()
+        UseTestProfile()
         IO.File.Delete(IO.Path.Combine(IO.Path.GetTempPath(), "Tutis.log"))
         Dim outlook As Process = Start("outlook.exe", "", "30")
         Threading.Thread.Sleep(2000)
