@@ -128,7 +128,7 @@ Namespace Atalasoft.Imaging.WinControls
             If ScaleMode = PrintScaleMode.StretchToFit Then
                 e.Graphics.DrawImage(image, area)
             Else
-                e.Graphics.DrawImage(image, PdfRasterizer.Placement(image, area, ScaleMode = PrintScaleMode.ReduceToFit, ScaleMode = PrintScaleMode.FitToMargins, Center))
+                e.Graphics.DrawImage(image, PageSpooler.Placement(image, area, ScaleMode = PrintScaleMode.ReduceToFit, ScaleMode = PrintScaleMode.FitToMargins, Center))
             End If
             m_next += 1
             e.HasMorePages = m_next < m_images.Count

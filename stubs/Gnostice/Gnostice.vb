@@ -152,7 +152,7 @@ Namespace Gnostice.PDFOne.PDFPrinter
 
         Private Sub OnPrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
             Dim page As Bitmap = m_pages(m_next)
-            e.Graphics.DrawImage(page, PdfRasterizer.Placement(page, e.MarginBounds, PageScaleType = PrintScaleType.ReduceToFit, PageScaleType = PrintScaleType.FitOnePage, True))
+            e.Graphics.DrawImage(page, PageSpooler.Placement(page, e.MarginBounds, PageScaleType = PrintScaleType.ReduceToFit, PageScaleType = PrintScaleType.FitOnePage, True))
             RaiseEvent AfterPrintPage(Me, m_next + 1, e)
             m_next += If(ReversePageOrder, -1, 1)
             e.HasMorePages = m_next >= 0 AndAlso m_next < m_pages.Count

@@ -30,23 +30,4 @@ Friend Module PdfRasterizer
             Directory.Delete(folder, True)
         End Try
     End Function
-
-    ''' <summary>
-    ''' Where the image goes inside the area (hundredths of an inch): at its own size when neither
-    ''' fit flag is set, reduced to fit when larger (reduce), scaled up or down to fit (fit), keeping
-    ''' its shape; centred in the area or at its top left.
-    ''' </summary>
-    Public Function Placement(ByVal image As Image, ByVal area As Rectangle, ByVal reduce As Boolean, ByVal fit As Boolean, ByVal center As Boolean) As RectangleF
-        Dim width As Single = image.Width * 100.0F / image.HorizontalResolution
-        Dim height As Single = image.Height * 100.0F / image.VerticalResolution
-        Dim scale As Single = Math.Min(area.Width / width, area.Height / height)
-        If fit OrElse (reduce AndAlso scale < 1) Then
-            width *= scale
-            height *= scale
-        End If
-        If center Then
-            Return New RectangleF(area.Left + (area.Width - width) / 2, area.Top + (area.Height - height) / 2, width, height)
-        End If
-        Return New RectangleF(area.Left, area.Top, width, height)
-    End Function
 End Module
