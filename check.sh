@@ -13,6 +13,5 @@ fi
 bash stubs/printer.sh >/dev/null
 dotnet build Elneto.slnx -nologo -v q
 runner=$(find ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48 -name xunit.console.exe)
-# The tests start once the X server answers.
-MONO_IOMAP=all xvfb-run -a -s "-screen 0 1024x768x24" bash -c \
-  'for i in $(seq 50); do xdotool getmouselocation >/dev/null 2>&1 && break; sleep 0.2; done; mono "$0" bin/tests/Tests.dll' "$runner"
+# -noreset: the X server must not reset (and refuse the next program) whenever its last client leaves.
+MONO_IOMAP=all xvfb-run -a -s "-noreset -screen 0 1024x768x24" mono "$runner" bin/tests/Tests.dll

@@ -11,6 +11,9 @@ Namespace My
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
         Protected Overrides Sub OnCreateMainForm()
             Me.MainForm = Global.Tutis.frmMain
+            ' Tutis runs hidden. Its Load hides the form, but Load runs before the form is first
+            ' shown, so it is hidden again once shown.
+            AddHandler Me.MainForm.Shown, Sub(sender, e) Me.MainForm.Visible = False
         End Sub
     End Class
 End Namespace
