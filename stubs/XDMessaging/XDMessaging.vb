@@ -10,7 +10,6 @@ Namespace XDMessaging
     End Enum
 
     Public Class DataGram
-        Public Property Channel As String
         Public Property Message As String
     End Class
 
@@ -109,7 +108,7 @@ Namespace XDMessaging
                             Catch ex As IOException
                                 Continue For
                             End Try
-                            RaiseEvent MessageReceived(Me, New XDMessageEventArgs With {.DataGram = New DataGram With {.Channel = channel.Key, .Message = message}})
+                            RaiseEvent MessageReceived(Me, New XDMessageEventArgs With {.DataGram = New DataGram With {.Message = message}})
                         End If
                     Next
                 Next
