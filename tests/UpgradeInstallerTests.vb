@@ -31,12 +31,13 @@ Public Class UpgradeInstallerTests
     End Sub
 
     <Fact>
-    Public Sub NoArgumentShowsTheErrorAndStaysOpen()
+    Public Sub NoArgumentShowsTheErrorAndTheWindowAgain()
         Dim program As Process = Start("UpgradeInstaller.exe")
         Click("Continue...")
         Assert.NotNull(FindWindow("ExecuteInstaller"))
         Click("OK")
         Assert.False(program.WaitForExit(2000))
+        Assert.NotNull(FindWindow("Upgrade"))
         program.Kill()
     End Sub
 End Class

@@ -83,6 +83,9 @@ Friend Class frmPrintIMAGE
 StartPrintingImages_EH:
         sErrText = "Error " & Err.Number & " occurred.  Reason: " & Err.Description
         YSUtil_MsgBox(sErrText, MsgBoxStyle.ApplicationModal + MsgBoxStyle.OkOnly, m_section & ".StartPrintingPDFs")
+        ' EndPrint did not run, so the document and viewer are released here.
+        If Not m_imagePrintDocument Is Nothing Then m_imagePrintDocument.Dispose()
+        If Not m_workspaceViewer Is Nothing Then m_workspaceViewer.Dispose()
 
 
     End Function

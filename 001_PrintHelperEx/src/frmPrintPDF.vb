@@ -204,8 +204,10 @@ AtalasoftPrintError:
 
         YSUtil_MsgBox(strMessage, MsgBoxStyle.OkCancel, m_section & ".AtalasoftPrintPDF")
 
-        ' Clear both references so a later call starts with new objects.
+        ' Release both so a later call starts with new objects.
+        If Not m_imagePrintDocument Is Nothing Then m_imagePrintDocument.Dispose()
         m_imagePrintDocument = Nothing
+        If Not m_workspaceViewer Is Nothing Then m_workspaceViewer.Dispose()
         m_workspaceViewer = Nothing
 
         Exit Function
@@ -298,6 +300,8 @@ FetchPageScaleTypeError:
 
 ExtractPagesError:
         YSUtil_MsgBox("Error occurred at line " & iLocation & ".  Reason: " & Err.Description, MsgBoxStyle.OkOnly, m_section & ".GnosticeInitializePrintingPDFs")
+        If Not memStream Is Nothing Then memStream.Dispose()
+        If Not pdfDoc Is Nothing Then pdfDoc.Dispose()
         Exit Function
     End Function
 

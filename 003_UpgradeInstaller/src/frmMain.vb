@@ -24,6 +24,7 @@ Public Class frmMain
         Me.Visible = False
         Me.Refresh()
         If Not ExecuteInstaller() Then
+            Me.Visible = True
             Exit Sub
         End If
         Me.Close()
@@ -38,7 +39,7 @@ Error_Details:
         Dim installerFilePath As String
         ExecuteInstaller = False
         ' With no command-line argument this throws; the handler reports it and returns False, so
-        ' the form is not closed.
+        ' the form is shown again and not closed.
         installerFilePath = My.Application.CommandLineArgs.Item(0)
         Process.Start(installerFilePath)
         ExecuteInstaller = True
