@@ -59,9 +59,9 @@ Public Class frmMain
         m_timer.Interval = 1000
         m_timer.Start()
 
-        InitializeMode(CType(1, XDTransportMode))
+        InitializeMode(XDTransportMode.Compatibility)
         GiveFocusBack()
-        m_broadcast.SendToChannel("OutlookCommand", m_commandReady.ToString() & Me.Handle.ToString())
+        m_broadcast.SendToChannel("OutlookCommand", m_commandReady & Me.Handle.ToString())
 
         Me.Visible = False
 
@@ -99,7 +99,7 @@ SafeExit:
 
         Dim msg As String
 
-        msg = CType(e.DataGram.Message, String)
+        msg = e.DataGram.Message
         m_queue.Enqueue(msg)
 
         Exit Sub
@@ -147,7 +147,7 @@ SafeExit:
         ElseIf command = m_commandCheckForUpdatesShowProgress Then
             CheckForUpgrades(commandData, True)
         ElseIf command = m_commandReady Then
-            m_broadcast.SendToChannel("OutlookCommand", m_commandReady.ToString() & Me.Handle.ToString())
+            m_broadcast.SendToChannel("OutlookCommand", m_commandReady & Me.Handle.ToString())
         ElseIf command = m_commandExit Then
             SharedGlobals.WriteToLog("MessageReceived", "Exiting")
             m_listener.UnRegisterChannel("TutisCommand")
@@ -177,7 +177,6 @@ SafeExit:
         Dim otherName As String
         Dim section As String
         Dim addInId As Integer
-        Dim names As String
         Dim pieces() As String
         Dim divider() As String = {"; "}
         Dim fudge As Integer
@@ -186,12 +185,11 @@ SafeExit:
         CheckForSecurity = False
         fudge = 10
 
-        names = commandData
         fudge = 12
 
-        pieces = names.Split(divider, StringSplitOptions.RemoveEmptyEntries)
+        pieces = commandData.Split(divider, StringSplitOptions.RemoveEmptyEntries)
 
-        SharedGlobals.WriteToLog("Tick", "Names: " & names)
+        SharedGlobals.WriteToLog("Tick", "Names: " & commandData)
 
         For i As Integer = 0 To pieces.Length - 1 Step 3
             section = pieces(i)
@@ -199,7 +197,7 @@ SafeExit:
             If section <> "ElnetoSoftwareEngine" Then
                 fName = pieces(i + 1)
                 otherName = pieces(i + 2)
-                addInId = CInt(GetSetting(YSUtil_GetAppTitle(), CStr(section), "AddInId", CStr(0)))
+                addInId = CInt(GetSetting(YSUtil_GetAppTitle(), section, "AddInId", CStr(0)))
 
                 If Not (addInId = m_addInIdContactsSortOrder Or addInId = m_addInIdInternal) Then
                     If addInId = m_addInIdDuplicateEliminators Then
@@ -229,7 +227,7 @@ SafeExit:
 
         GiveFocusBack = False
 
-        m_broadcast.SendToChannel("OutlookCommand", m_commandOutlookTakeFocusBack.ToString())
+        m_broadcast.SendToChannel("OutlookCommand", m_commandOutlookTakeFocusBack)
         GiveFocusBack = True
 
         Exit Function
@@ -303,7 +301,7 @@ SafeExit:
 
         Exit Function
 SafeExit:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, CType(MsgBoxStyle.OkOnly, MsgBoxResult), "Tutis.AllowedToRun")
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "Tutis.AllowedToRun")
     End Function
 
     Private Function CheckDuplicateEliminators(originalFriendlyName As String, section As String) As Boolean
@@ -397,8 +395,7 @@ SafeExit:
         Dim otherName As String
         Dim section As String
         Dim addInId As Integer
-        Dim names As String
-        Dim i As Long
+        Dim i As Integer
         Dim dot As String
         Dim upgrade As ElnetoRegistration.CUpgrade
         Dim upgradeAvailable As String
@@ -440,14 +437,13 @@ SafeExit:
         upgradeAvailable = upgrade.IsUpgradeAvailable(keyForInstructions, dot, showProgress)
 
         fudge = 8
-        names = myCommandData
         SharedGlobals.WriteToLog("CheckForUpgrades", "Names: " & myCommandData)
 
         For i = 3 To dataNames.Length - 1 Step 3
             fudge = 10
-            section = dataNames(CInt(i))
-            fName = dataNames(CInt(i + 1))
-            otherName = dataNames(CInt(i + 2))
+            section = dataNames(i)
+            fName = dataNames(i + 1)
+            otherName = dataNames(i + 2)
             addInId = CInt(GetSetting(YSUtil_GetAppTitle(), section, "AddInId", CStr(0)))
 
             If CBool(GetSetting(YSUtil_GetAppTitle(), "ElnetoSoftware", section, "True")) Then
@@ -485,7 +481,7 @@ SafeExit:
                         upgradeURL = upgrade.UpgradeLocation(section, dot.Substring(0, 3))
                         fudge = 18
                         SharedGlobals.WriteToLog("CheckForUpgrades", "URL: " & upgradeURL & "; showProgress: " & CStr(showProgress))
-                        upgrade.InstallUpdate(m_broadcast, CStr(upgradeURL), showProgress)
+                        upgrade.InstallUpdate(m_broadcast, upgradeURL, showProgress)
                         Exit For
                     End If
                 End If
@@ -518,7 +514,7 @@ SafeExit:
         Cursor.Current = Cursors.Default
         Me.Visible = False
         completeTitle = "Error occurred at line " & CStr(fudge) & "(" & CStr(Err.LastDllError) & ").  Reason: " & Err.Description
-        YSUtil_MsgBox(completeTitle, CType(MsgBoxStyle.OkOnly, MsgBoxResult), "Tutis.CheckForUpgrades")
+        YSUtil_MsgBox(completeTitle, MsgBoxStyle.OkOnly, "Tutis.CheckForUpgrades")
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs)
