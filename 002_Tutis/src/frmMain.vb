@@ -179,13 +179,13 @@ SafeExit:
         Dim addInId As Integer
         Dim pieces() As String
         Dim divider() As String = {"; "}
-        Dim fudge As Integer
+        Dim iLocation As Integer
 
         SharedGlobals.WriteToLog("Tick", "Entering")
         CheckForSecurity = False
-        fudge = 10
+        iLocation = 10
 
-        fudge = 12
+        iLocation = 12
 
         pieces = commandData.Split(divider, StringSplitOptions.RemoveEmptyEntries)
 
@@ -201,12 +201,12 @@ SafeExit:
 
                 If Not (addInId = m_addInIdContactsSortOrder Or addInId = m_addInIdInternal) Then
                     If addInId = m_addInIdDuplicateEliminators Then
-                        fudge = 14
+                        iLocation = 14
                         CheckDuplicateEliminators(fName, section)
                     Else
-                        fudge = 16
+                        iLocation = 16
                         If Not AllowedToRun(fName, section, addInId) Then
-                            fudge = 18
+                            iLocation = 18
                             m_broadcast.SendToChannel("OutlookCommand", m_commandOutlookDisableOneModule & section)
                         End If
                     End If
@@ -219,7 +219,7 @@ SafeExit:
         SharedGlobals.WriteToLog("Tick", "Leaving")
         Exit Function
 SafeExit:
-        YSUtil_MsgBox("Error occurred at line " & CStr(fudge) & ".  Reason: " & Err.Description, MsgBoxResult.Ok, "Tutis.CheckForTutis")
+        YSUtil_MsgBox("Error occurred at line " & CStr(iLocation) & ".  Reason: " & Err.Description, MsgBoxResult.Ok, "Tutis.CheckForTutis")
     End Function
 
     Private Function GiveFocusBack() As Boolean
@@ -311,28 +311,28 @@ SafeExit:
         Dim friendlyName As String
         Dim contents As String
         Dim i As Integer
-        Dim fudge As Integer
+        Dim iLocation As Integer
 
         CheckDuplicateEliminators = False
-        fudge = 4
+        iLocation = 4
 
         fileNames = New ElnetoShared.CFileList()
 
         fileNames.FileNameMask = "Duplicate*.lic"
         fileNames.FolderName = My.Application.Info.DirectoryPath
 
-        fudge = 20
+        iLocation = 20
 
         SharedGlobals.WriteToLog("CheckDuplicateEliminators", "Looking for " & My.Application.Info.DirectoryPath & "\*.lic")
         SharedGlobals.WriteToLog("CheckDuplicateEliminators", "Found " & CStr(fileNames.FileCount()) & " candidates")
 
         For i = 1 To fileNames.FileCount()
             SharedGlobals.WriteToLog("CheckDuplicateEliminators", "Checking " & fileNames.FileName(i))
-            fudge = 22
+            iLocation = 22
             section = fileNames.FileName(i).Substring(0, Len(fileNames.FileName(i)) - 4)
-            fudge = 24
+            iLocation = 24
             contents = ReadContents(My.Application.Info.DirectoryPath & "\" & fileNames.FileName(i))
-            fudge = 26
+            iLocation = 26
             If contents = "Duplicate Appointments Eliminator" Then
                 lookingFor = 8
             ElseIf contents = "Duplicate Contacts Eliminator" Then
@@ -352,9 +352,9 @@ SafeExit:
             ElseIf contents = "Duplicate Eliminator Bundle" Or contents = "Eliminator Bundle" Then
                 lookingFor = m_addInIdDuplicateEliminators
             End If
-            fudge = 28
+            iLocation = 28
             SaveSetting(YSUtil_GetAppTitle(), section, "AddInId", CStr(lookingFor))
-            fudge = 30
+            iLocation = 30
             If Not AllowedToRun(contents, section, lookingFor) Then
                 m_broadcast.SendToChannel("OutlookCommand", m_commandOutlookDisableOneModule & section)
             End If
@@ -362,7 +362,7 @@ SafeExit:
         CheckDuplicateEliminators = False
         Exit Function
 SafeExit:
-        contents = "Error occurred at line " & CStr(fudge) & ". Reason: " & Err.Description
+        contents = "Error occurred at line " & CStr(iLocation) & ". Reason: " & Err.Description
         YSUtil_MsgBox(contents, MsgBoxResult.Ok, "ElnetoSoftware.CheckDuplicateEliminators")
     End Function
 
@@ -390,13 +390,13 @@ SafeExit:
         On Error GoTo SafeExit
 
         Dim dataNames() As String
-        Dim fudge As Integer
+        Dim iLocation As Integer
         Dim fName As String
         Dim otherName As String
         Dim section As String
         Dim addInId As Integer
         Dim i As Integer
-        Dim dot As String
+        Dim version As String
         Dim upgrade As ElnetoRegistration.CUpgrade
         Dim upgradeAvailable As String
         Dim upgradeInFuture As String
@@ -407,7 +407,7 @@ SafeExit:
         Dim completeInstructions As String
         Dim divider() As String = {"; "}
 
-        fudge = 2
+        iLocation = 2
         If showProgress Then
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
             Me.TopLevel = True
@@ -420,13 +420,13 @@ SafeExit:
             My.Application.DoEvents()
         End If
 
-        fudge = 4
+        iLocation = 4
         dataNames = myCommandData.Split(divider, StringSplitOptions.RemoveEmptyEntries)
         keyForInstructions = dataNames(0)
         otherName = dataNames(1)
-        dot = dataNames(2)
+        version = dataNames(2)
 
-        fudge = 6
+        iLocation = 6
         complete = True
 
         SaveSetting(YSUtil_GetAppTitle(), "ElnetoSoftware", "LastUpdateCheck", CStr(Microsoft.VisualBasic.DateAndTime.Today))
@@ -434,13 +434,13 @@ SafeExit:
         upgrade = New ElnetoRegistration.CUpgrade
         upgradeInFuture = "Unknown"
 
-        upgradeAvailable = upgrade.IsUpgradeAvailable(keyForInstructions, dot, showProgress)
+        upgradeAvailable = upgrade.IsUpgradeAvailable(keyForInstructions, version, showProgress)
 
-        fudge = 8
+        iLocation = 8
         SharedGlobals.WriteToLog("CheckForUpgrades", "Names: " & myCommandData)
 
         For i = 3 To dataNames.Length - 1 Step 3
-            fudge = 10
+            iLocation = 10
             section = dataNames(i)
             fName = dataNames(i + 1)
             otherName = dataNames(i + 2)
@@ -448,13 +448,13 @@ SafeExit:
 
             If CBool(GetSetting(YSUtil_GetAppTitle(), "ElnetoSoftware", section, "True")) Then
                 If upgradeAvailable <> "Yes" Then
-                    fudge = 12
+                    iLocation = 12
                     upgradeInFuture = upgrade.IsUpgradeAvailable(section, otherName, showProgress)
                 End If
 
                 If upgradeAvailable = "Yes" Or upgradeInFuture = "Yes" Then
                     Dim upgradeURL As String
-                    fudge = 14
+                    iLocation = 14
                     complete = False
 
                     SharedGlobals.WriteToLog("CheckForUpgrades", "Asking to upgrade")
@@ -477,9 +477,9 @@ SafeExit:
 
                     frmAsk.lblInstructions.Text = instructions & " " & fName & " " & completeInstructions
                     If frmAsk.ShowDialog() = System.Windows.Forms.DialogResult.Yes Then
-                        fudge = 16
-                        upgradeURL = upgrade.UpgradeLocation(section, dot.Substring(0, 3))
-                        fudge = 18
+                        iLocation = 16
+                        upgradeURL = upgrade.UpgradeLocation(section, version.Substring(0, 3))
+                        iLocation = 18
                         SharedGlobals.WriteToLog("CheckForUpgrades", "URL: " & upgradeURL & "; showProgress: " & CStr(showProgress))
                         upgrade.InstallUpdate(m_broadcast, upgradeURL, showProgress)
                         Exit For
@@ -488,7 +488,7 @@ SafeExit:
             End If
         Next
 
-        fudge = 20
+        iLocation = 20
         If complete And showProgress Then
             YSUtil_LoadLanguageStrings(m_langStrings, "ElnetoSoftware")
             completeTitle = YSUtil_GetHelpForControl(m_langStrings, CStr(208))
@@ -513,7 +513,7 @@ SafeExit:
 SafeExit:
         Cursor.Current = Cursors.Default
         Me.Visible = False
-        completeTitle = "Error occurred at line " & CStr(fudge) & "(" & CStr(Err.LastDllError) & ").  Reason: " & Err.Description
+        completeTitle = "Error occurred at line " & CStr(iLocation) & "(" & CStr(Err.LastDllError) & ").  Reason: " & Err.Description
         YSUtil_MsgBox(completeTitle, MsgBoxStyle.OkOnly, "Tutis.CheckForUpgrades")
     End Sub
 
