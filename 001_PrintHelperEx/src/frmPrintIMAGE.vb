@@ -24,9 +24,9 @@ Friend Class frmPrintIMAGE
 
         StartPrintingImages = False
 
-        Dim PegboardPageSetup As System.Drawing.Printing.PageSettings = FetchPageSettings()
+        Dim pageSettings As System.Drawing.Printing.PageSettings = FetchPageSettings()
 
-        Dim PegboardPrinterSettings As System.Drawing.Printing.PrinterSettings = FetchPrinterSettings()
+        Dim printerSettings As System.Drawing.Printing.PrinterSettings = FetchPrinterSettings()
 
         profileName = GetSetting("ElnetoSoftware", "ElnetoSoftware", "CurrentProfile", "ElnetoSoftware - Outlook")
 
@@ -45,8 +45,7 @@ Friend Class frmPrintIMAGE
 
         ' StandardPrintController prints without the progress dialog that PrintDocument shows by
         ' default.
-        Dim _standardPrintController As New System.Drawing.Printing.StandardPrintController()
-        m_imagePrintDocument.PrintController = _standardPrintController
+        m_imagePrintDocument.PrintController = New System.Drawing.Printing.StandardPrintController()
 
 
         ' Now set the print options and print
@@ -59,9 +58,9 @@ Friend Class frmPrintIMAGE
             m_imagePrintDocument.ScaleMode = PrintScaleMode.None
         End If
 
-        m_imagePrintDocument.DefaultPageSettings = PegboardPageSetup
+        m_imagePrintDocument.DefaultPageSettings = pageSettings
 
-        m_imagePrintDocument.PrinterSettings = PegboardPrinterSettings
+        m_imagePrintDocument.PrinterSettings = printerSettings
 
         ' Iterates through the collection of images inside the ImagePrintDocument class.
 

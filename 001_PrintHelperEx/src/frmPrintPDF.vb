@@ -15,11 +15,11 @@ Partial Friend Class frmPrintPDF
 
     'VARIABLES SPECIFIC TO ATALASOFT IMAGE PRINTER
     '///////////////////////////////////////////
-    Private m_workspaceViewer As AtalaSoft.Imaging.WinControls.WorkspaceViewer
+    Private m_workspaceViewer As Atalasoft.Imaging.WinControls.WorkspaceViewer
     ''' <summary>
     ''' Declared WithEvents so that EndPrint and QueryPageSettings are handled below.
     ''' </summary>
-    Private WithEvents m_imagePrintDocument As AtalaSoft.Imaging.WinControls.ImagePrintDocument
+    Private WithEvents m_imagePrintDocument As Atalasoft.Imaging.WinControls.ImagePrintDocument
     ''' <summary>
     ''' Zero-based index of the next image whose orientation QueryPageSettings sets.
     ''' </summary>
@@ -125,18 +125,18 @@ StartPrintingPDFsError:
     Private Sub Form_Initialize_Renamed()
         ' The form only hosts printing. Load, Shown and Activated hide it again, because showing
         ' the form makes it visible.
-        Me.visible = False
+        Me.Visible = False
     End Sub
 
     'MODULES SPECIFIC TO ATALASOFT PDF SOFTWARE
     '///////////////////////////////////////////    
     Private Sub frmPrintPDF_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         ShowInTaskbar = False
-        Me.visible = False
+        Me.Visible = False
     End Sub
 
     Private Sub frmPrintPDF_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
-        Me.visible = False
+        Me.Visible = False
     End Sub
 
     Private Sub frmPrintPDF_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
@@ -148,10 +148,9 @@ StartPrintingPDFsError:
         On Error GoTo AtalasoftPrintError
         Dim strMessage As String
         Dim iLocation As Integer
-        Dim controller As System.Drawing.Printing.StandardPrintController
         Dim ps As System.Drawing.Printing.PageSettings
         Dim printerSettings As System.Drawing.Printing.PrinterSettings
-        Dim atalaDecoder As AtalaSoft.Imaging.Codec.Pdf.PdfDecoder
+        Dim atalaDecoder As Atalasoft.Imaging.Codec.Pdf.PdfDecoder
         iLocation = 2
         AtalasoftPrintPDF = False
         iLocation = 3
@@ -159,22 +158,21 @@ StartPrintingPDFsError:
         printerSettings = FetchPrinterSettings()
 
         iLocation = 4
-        atalaDecoder = New AtalaSoft.Imaging.Codec.Pdf.PdfDecoder()
+        atalaDecoder = New Atalasoft.Imaging.Codec.Pdf.PdfDecoder()
         WriteToLog("AtalasoftPrintPDF", "Default resolution: " & atalaDecoder.Resolution.ToString)
         ' Set before the decoder is registered and before Open below, which decodes the file
         ' through the registered decoders.
         atalaDecoder.Resolution = 200
         WriteToLog("AtalasoftPrintPDF", "New Default resolution: " & atalaDecoder.Resolution.ToString)
-        AtalaSoft.Imaging.Codec.RegisteredDecoders.Decoders.Add(atalaDecoder)
+        Atalasoft.Imaging.Codec.RegisteredDecoders.Decoders.Add(atalaDecoder)
 
-        m_workspaceViewer = New AtalaSoft.Imaging.WinControls.WorkspaceViewer
+        m_workspaceViewer = New Atalasoft.Imaging.WinControls.WorkspaceViewer
         m_workspaceViewer.Open(strPath)
         iLocation = 6
-        m_imagePrintDocument = New AtalaSoft.Imaging.WinControls.ImagePrintDocument(m_workspaceViewer.Images)
+        m_imagePrintDocument = New Atalasoft.Imaging.WinControls.ImagePrintDocument(m_workspaceViewer.Images)
         ' StandardPrintController prints without the page progress dialog that .NET shows by
         ' default.
-        controller = New System.Drawing.Printing.StandardPrintController
-        m_imagePrintDocument.PrintController = controller
+        m_imagePrintDocument.PrintController = New System.Drawing.Printing.StandardPrintController
         m_imagePrintDocument.Center = True
         m_imagePrintDocument.DocumentName = m_section & ": " & System.IO.Path.GetFileName(strPath)
         m_imagePrintDocument.OriginAtMargins = True
@@ -213,23 +211,23 @@ AtalasoftPrintError:
         Exit Function
     End Function
 
-    Private Function FetchAtalasoftPageScaleType() As AtalaSoft.Imaging.WinControls.PrintScaleMode
+    Private Function FetchAtalasoftPageScaleType() As Atalasoft.Imaging.WinControls.PrintScaleMode
         On Error GoTo FetchPageScaleTypeError
         Dim strMessage As String
         Dim strProfileName As String
         Dim iScale As Integer
         ' Assigned first so that unknown values and errors still return ReduceToFit.
-        FetchAtalasoftPageScaleType = AtalaSoft.Imaging.WinControls.PrintScaleMode.ReduceToFit
+        FetchAtalasoftPageScaleType = Atalasoft.Imaging.WinControls.PrintScaleMode.ReduceToFit
         strProfileName = GetSetting("ElnetoSoftware", "ElnetoSoftware", "CurrentProfile", "ElnetoSoftware - Outlook")
         ' 0 = None, 1 = ReduceToFit (the default), 2 = StretchToFit. Any other number keeps
         ' ReduceToFit. A non-numeric value raises in CInt and also leaves ReduceToFit.
         iScale = CInt(GetSetting(strProfileName, m_section, "ReduceToFit", CStr(1)))
         If iScale = 0 Then
-            FetchAtalasoftPageScaleType = AtalaSoft.Imaging.WinControls.PrintScaleMode.None
+            FetchAtalasoftPageScaleType = Atalasoft.Imaging.WinControls.PrintScaleMode.None
         ElseIf iScale = 1 Then
-            FetchAtalasoftPageScaleType = AtalaSoft.Imaging.WinControls.PrintScaleMode.ReduceToFit
+            FetchAtalasoftPageScaleType = Atalasoft.Imaging.WinControls.PrintScaleMode.ReduceToFit
         ElseIf iScale = 2 Then 'No longer supporting stretch
-            FetchAtalasoftPageScaleType = AtalaSoft.Imaging.WinControls.PrintScaleMode.StretchToFit
+            FetchAtalasoftPageScaleType = Atalasoft.Imaging.WinControls.PrintScaleMode.StretchToFit
         End If
         WriteToLog("FetchAtalasoftPageScaleType", "Page scale type: " & FetchAtalasoftPageScaleType.ToString)
         Exit Function
@@ -307,7 +305,6 @@ ExtractPagesError:
 
     Private Function GnosticeStartPrintingPDFs() As Boolean
         Dim pageSettings As Drawing.Printing.PageSettings
-        Dim scaleType As Gnostice.PDFOne.PDFPrinter.PrintScaleType
         Dim iLocation As Integer
         Dim strMessage As String
         On Error GoTo ExtractPagesError
@@ -322,8 +319,7 @@ ExtractPagesError:
             iLocation = 6
             m_pdfPrinter.OffsetHardMargins = True
             iLocation = 8
-            scaleType = FetchPageScaleType()
-            m_pdfPrinter.PageScaleType = scaleType
+            m_pdfPrinter.PageScaleType = FetchPageScaleType()
             m_pdfPrinter.PageSubRange = Gnostice.PDFOne.PDFPrinter.PrintSubRange.AllPages
             m_pdfPrinter.ReversePageOrder = False
             m_pdfPrinter.ShowPrintStatus = False
@@ -581,7 +577,7 @@ EndPrintError:
 
     Private Sub m_imagePrintDocument_QueryPageSettings(ByVal sender As Object, ByVal e As System.Drawing.Printing.QueryPageSettingsEventArgs) Handles m_imagePrintDocument.QueryPageSettings
         On Error GoTo QueryPageSettingsError
-        Dim image As AtalaSoft.Imaging.AtalaImage
+        Dim image As Atalasoft.Imaging.AtalaImage
         ' The index is read before the increment. The first page reads Images(0) and is logged as
         ' page 1.
         image = m_workspaceViewer.Images(m_currentPage)
